@@ -131,6 +131,11 @@ Public Class ChildDetailRoot
 
 End Class
 ''' <summary>
+''' An entry of ChildDetail.otherCsawList. None of its values is read, so it holds none.
+''' </summary>
+Public Class OtherCsaw
+End Class
+''' <summary>
 ''' Subclassing gives XAML a non-generic type it can name, since WPF XAML cannot construct
 ''' Dictionary(Of String, String) directly.
 ''' </summary>

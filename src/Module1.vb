@@ -23,6 +23,10 @@ Module Module1
     Public miniPreviewProcIdLogFile As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "miniPreviewProcId.log")
     Public eventLogFile As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "events.log")
     Public errorLogFile As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "errors.log")
+    ''' <summary>
+    ''' Base address of the missing-children API: MISSINGKIDS_API_URL, else the public host.
+    ''' </summary>
+    Public apiBaseUrl As String = If(Environment.GetEnvironmentVariable("MISSINGKIDS_API_URL"), "https://api.missingkids.org")
 
     Public HairColorsDict As Dictionary(Of String, String) = New Dictionary(Of String, String) From {
                       {"auburn", "Auburn"},
@@ -59,6 +63,38 @@ Module Module1
                       {"unknown", "Unknown"},
                       {"white", "White"}
                   }
+
+    ''' <summary>
+    ''' Prints each missing child of the state in the first argument with its case details.
+    ''' </summary>
+    Public Sub Main(args As String())
+        StartupArgs = args
+        If args.Length = 0 Then
+            Console.WriteLine("Usage: MissingKidSaver <state abbreviation, such as PA>")
+            Return
+        End If
+
+        Dim persons As List(Of ChildSearchPerson) = GetMissingChildren(args(0))
+        If IsNothing(persons) Then
+            Console.WriteLine($"No missing children found for {args(0)}.")
+            Return
+        End If
+
+        For Each person As ChildSearchPerson In persons
+            Dim child As ChildDetail = GetMissingChildDetail(person.orgPrefix, person.caseNumber, person.seqNumber)
+            If IsNothing(child) Then Continue For
+
+            Console.WriteLine($"{child.firstName} {child.lastName}")
+            Console.WriteLine($"{vbTab}Age Now: {GetPersonAge(child.birthDate)}")
+            Console.WriteLine($"{vbTab}Missing Since: {child.missingDate:MMM d, yyyy}")
+            Console.WriteLine($"{vbTab}Missing From: {child.missingCity}, {child.missingState}")
+            Console.WriteLine($"{vbTab}Height: {convertInches(child.height)}")
+            Console.WriteLine($"{vbTab}Weight: {child.weight}")
+            Console.WriteLine($"{vbTab}Hair: {GetHairColor(child.hairColor)}")
+            Console.WriteLine($"{vbTab}Eyes: {GetEyeColor(child.eyeColor)}")
+            Console.WriteLine($"{vbTab}Race: {GetRace(child.race)}")
+        Next
+    End Sub
 
     ' Returns string value of given shorthand hair color. If not in dictionary, returns given shorthand
     Public Function GetHairColor(shorthand As String) As String
@@ -270,7 +306,7 @@ Module Module1
             If Not IsNothing(converted) Then returnVal = converted.childBean
         Else
             Try
-                Dim childDetailJson As String = DownloadString($"https://api.missingkids.org/missingkids/servlet/JSONDataServlet?action=childDetail&orgPrefix={orgPrefix}&caseNum={CaseNum}&seqNum=1&caseLang=en_US&searchLang=en_US&LanguageId=en_US", 5000)
+                Dim childDetailJson As String = DownloadString($"{apiBaseUrl}/missingkids/servlet/JSONDataServlet?action=childDetail&orgPrefix={orgPrefix}&caseNum={CaseNum}&seqNum=1&caseLang=en_US&searchLang=en_US&LanguageId=en_US", 5000)
 
                 ' A reply without "success" leaves the cached file untouched and returns Nothing,
                 ' without falling back or logging.
@@ -337,7 +373,7 @@ Module Module1
             If Not IsNothing(converted) Then returnVal = converted.persons
         Else
             Try
-                Dim missingChildJson As String = DownloadString($"https://api.missingkids.org/missingkids/servlet/JSONDataServlet?action=publicSearch&searchLang=en_US&search=new&LanguageId=en_US&caseType=All&zip=&firstName=&lastName=&orderBy=MostRecent&subjToSearch=child&missCity=&missState={stateAbbr}&missCountry=All&fromDate=&toDate=&age_1=&age_2=&ageMissing_1=&ageMissing_2=&race=All&hairColor=All&eyeColor=All", 5000)
+                Dim missingChildJson As String = DownloadString($"{apiBaseUrl}/missingkids/servlet/JSONDataServlet?action=publicSearch&searchLang=en_US&search=new&LanguageId=en_US&caseType=All&zip=&firstName=&lastName=&orderBy=MostRecent&subjToSearch=child&missCity=&missState={stateAbbr}&missCountry=All&fromDate=&toDate=&age_1=&age_2=&ageMissing_1=&ageMissing_2=&race=All&hairColor=All&eyeColor=All", 5000)
 
                 ' If there was no error on download, update the json file
                 If missingChildJson.Contains("success") Then
