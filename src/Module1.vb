@@ -286,7 +286,7 @@ Module Module1
             Dim fileAge As Long = DateDiff(DateInterval.Minute, lastFileMode, Now)
             Dim str As String = $"Info - {Now.ToString} -- Module1.GetMissingChildDetail(orgPrefix={orgPrefix}, CaseNum={CaseNum}, seqNumber={seqNumber})"
             str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(childDetailFile)} ~lfLastModified = {lastFileMode}"
-            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(childDetailFile)} ~FileAge = {fileAge}{New String(vbCrLf, 2)}"
+            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(childDetailFile)} ~FileAge = {fileAge}{vbCrLf}{vbCrLf}"
 
             AppendLog(MissingKidSaver.eventLogFile, str)
 
@@ -324,7 +324,7 @@ Module Module1
                 ' Stack frame lines begin with three spaces, which become two tabs so frames nest
                 ' under the message in the log.
                 Dim mySplitter As String = ex.StackTrace.Replace("\n", "\n" & vbTab & vbTab).Replace("   ", vbTab & vbTab)
-                str = $"{str}{vbCrLf}{mySplitter}{New String(vbCrLf, 2)}"
+                str = $"{str}{vbCrLf}{mySplitter}{vbCrLf}{vbCrLf}"
 
                 AppendLog(errorLogFile, str)
 
@@ -355,7 +355,7 @@ Module Module1
             Dim fileAge As Long = DateDiff(DateInterval.Minute, lastFileMode, Now)
             Dim str As String = $"Info - {Now.ToString} -- Module1.GetMissingChildren(stateAbbr={stateAbbr})"
             str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(missingChildrenFile)} ~lfLastModified = {lastFileMode}"
-            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(missingChildrenFile)} ~FileAge = {fileAge}{New String(vbCrLf, 2)}"
+            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(missingChildrenFile)} ~FileAge = {fileAge}{vbCrLf}{vbCrLf}"
 
             AppendLog(MissingKidSaver.eventLogFile, str)
 
@@ -389,7 +389,7 @@ Module Module1
                 Dim str As String = $"Error - {Now.ToString} -- Module1.GetMissingChildren(stateAbbr={stateAbbr})"
                 str &= $"{vbCrLf}{vbTab}{ex.Message}"
                 Dim mySplitter As String = ex.StackTrace.Replace("\n", "\n" & vbTab & vbTab).Replace("   ", vbTab & vbTab)
-                str = $"{str}{vbCrLf}{mySplitter}{New String(vbCrLf, 2)}"
+                str = $"{str}{vbCrLf}{mySplitter}{vbCrLf}{vbCrLf}"
                 AppendLog(errorLogFile, str)
 
                 ' we had an error downloading updated copy, see if the local file exists, if so, load it!

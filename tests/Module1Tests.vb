@@ -78,8 +78,10 @@ Public Class Module1Tests
         File.SetLastWriteTime(cacheFile, Now.AddHours(-2))
         Module1.apiBaseUrl = closedUrl
         Assert.Equal(2, Module1.GetMissingChildren("PA").Count)
-        Assert.Contains("Error - ", File.ReadAllText(Module1.errorLogFile))
-        Assert.Contains("GetMissingChildren(stateAbbr=PA)", File.ReadAllText(Module1.errorLogFile))
+        Dim errorLog As String = File.ReadAllText(Module1.errorLogFile)
+        Assert.StartsWith("Error - ", errorLog)
+        Assert.Contains("GetMissingChildren(stateAbbr=PA)", errorLog)
+        Assert.EndsWith(vbCrLf & vbCrLf, errorLog)
     End Sub
 
     <Fact>
