@@ -21,7 +21,7 @@ Public Module ApiStandIn
     ''' <summary>
     ''' Starts answering requests on http://127.0.0.1:port/ in the background.
     ''' </summary>
-    Public Function Start(port As Integer) As HttpListener
+    Public Sub Start(port As Integer)
         Dim children As JArray = JArray.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "children.json")))
         Dim listener As New HttpListener()
         listener.Prefixes.Add($"http://127.0.0.1:{port}/")
@@ -41,8 +41,7 @@ Public Module ApiStandIn
                                       End While
                                   End Sub) With {.IsBackground = True}
         serving.Start()
-        Return listener
-    End Function
+    End Sub
 
     Private Function Answer(children As JArray, query As Specialized.NameValueCollection) As JObject
         Select Case query("action")
