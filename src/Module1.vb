@@ -215,12 +215,13 @@ Module Module1
                 convertedText = " 13/16"
             Case Is <= 0.875
                 convertedText = " 7/8"
-            ' A fraction above 7/8 shows no fraction and counts as one more whole inch. Inches is
-            ' text here, so the + adds numerically only because the string is converted to a
-            ' number.
+            ' A fraction above 7/8 shows no fraction and counts as one more whole inch, and 12
+            ' inches carry into one more foot. Inches and Feet are text here, so the + adds
+            ' numerically only because the string is converted to a number.
             Case Is <= 1.0
                 convertedText = ""
                 Inches = Inches + 1
+                If Inches = 12 Then Feet = Feet + 1 : Inches = 0
             Case Else
                 convertedText = ""
         End Select
@@ -470,6 +471,8 @@ End Module
 Public Class DesignTimeListOfOtherPersonShortInfo
     Inherits List(Of OtherPersonShortInfo)
 
+    Private Declare Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Boolean
+
     Private Function Bitmap2BitmapImage(bitmap As System.Drawing.Bitmap) As BitmapImage
         Dim hBitmap As IntPtr = bitmap.GetHbitmap()
         Dim retval As BitmapImage = New BitmapImage()
@@ -487,6 +490,8 @@ Public Class DesignTimeListOfOtherPersonShortInfo
             memoryStream.Close()
         Catch ex As Exception
 
+        Finally
+            DeleteObject(hBitmap)
         End Try
 
         ' On failure this is the BitmapImage created above, with no source set.
