@@ -324,8 +324,8 @@ Module Module1
                 str &= $"{vbCrLf}{vbTab}{ex.Message}"
                 ' Stack frame lines begin with three spaces, which become two tabs so frames nest
                 ' under the message in the log.
-                Dim mySplitter As String = ex.StackTrace.Replace("\n", "\n" & vbTab & vbTab).Replace("   ", vbTab & vbTab)
-                str = $"{str}{vbCrLf}{mySplitter}{vbCrLf}{vbCrLf}"
+                Dim indentedStackTrace As String = ex.StackTrace.Replace("\n", "\n" & vbTab & vbTab).Replace("   ", vbTab & vbTab)
+                str = $"{str}{vbCrLf}{indentedStackTrace}{vbCrLf}{vbCrLf}"
 
                 AppendLog(errorLogFile, str)
 
@@ -389,8 +389,8 @@ Module Module1
             Catch ex As Exception
                 Dim str As String = $"Error - {Now.ToString} -- Module1.GetMissingChildren(stateAbbr={stateAbbr})"
                 str &= $"{vbCrLf}{vbTab}{ex.Message}"
-                Dim mySplitter As String = ex.StackTrace.Replace("\n", "\n" & vbTab & vbTab).Replace("   ", vbTab & vbTab)
-                str = $"{str}{vbCrLf}{mySplitter}{vbCrLf}{vbCrLf}"
+                Dim indentedStackTrace As String = ex.StackTrace.Replace("\n", "\n" & vbTab & vbTab).Replace("   ", vbTab & vbTab)
+                str = $"{str}{vbCrLf}{indentedStackTrace}{vbCrLf}{vbCrLf}"
                 AppendLog(errorLogFile, str)
 
                 ' we had an error downloading updated copy, see if the local file exists, if so, load it!
