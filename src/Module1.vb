@@ -283,10 +283,10 @@ Module Module1
 
         ' If local file exists and is less than an hour old, don't bother download new copy
         If File.Exists(childDetailFile) Then
-            Dim lastFileMode As Date = IO.File.GetLastWriteTime(childDetailFile)
-            Dim fileAge As Long = DateDiff(DateInterval.Minute, lastFileMode, Now)
+            Dim lastModified As Date = IO.File.GetLastWriteTime(childDetailFile)
+            Dim fileAge As Long = DateDiff(DateInterval.Minute, lastModified, Now)
             Dim str As String = $"Info - {Now.ToString} -- Module1.GetMissingChildDetail(orgPrefix={orgPrefix}, CaseNum={CaseNum}, seqNumber={seqNumber})"
-            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(childDetailFile)} ~lfLastModified = {lastFileMode}"
+            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(childDetailFile)} ~lfLastModified = {lastModified}"
             str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(childDetailFile)} ~FileAge = {fileAge}{vbCrLf}{vbCrLf}"
 
             AppendLog(MissingKidSaver.eventLogFile, str)
@@ -294,7 +294,7 @@ Module Module1
             ' DateDiff counts minute boundaries crossed, so a file is refreshed once 60 boundaries
             ' have passed since its last write. A write time in the future gives a negative age
             ' and keeps the cached copy.
-            If DateDiff(DateInterval.Minute, lastFileMode, Now) >= 60 Then downloadChildDetail = True
+            If DateDiff(DateInterval.Minute, lastModified, Now) >= 60 Then downloadChildDetail = True
         Else
             downloadChildDetail = True
         End If
@@ -352,15 +352,15 @@ Module Module1
 
         ' If local file exists, check it's file age. If less than an hour old, don't download!
         If File.Exists(missingChildrenFile) Then
-            Dim lastFileMode As Date = IO.File.GetLastWriteTime(missingChildrenFile)
-            Dim fileAge As Long = DateDiff(DateInterval.Minute, lastFileMode, Now)
+            Dim lastModified As Date = IO.File.GetLastWriteTime(missingChildrenFile)
+            Dim fileAge As Long = DateDiff(DateInterval.Minute, lastModified, Now)
             Dim str As String = $"Info - {Now.ToString} -- Module1.GetMissingChildren(stateAbbr={stateAbbr})"
-            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(missingChildrenFile)} ~lfLastModified = {lastFileMode}"
+            str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(missingChildrenFile)} ~lfLastModified = {lastModified}"
             str &= $"{vbCrLf}{vbTab}{System.IO.Path.GetFileName(missingChildrenFile)} ~FileAge = {fileAge}{vbCrLf}{vbCrLf}"
 
             AppendLog(MissingKidSaver.eventLogFile, str)
 
-            If DateDiff(DateInterval.Minute, lastFileMode, Now) >= 60 Then downloadMissingChildren = True
+            If DateDiff(DateInterval.Minute, lastModified, Now) >= 60 Then downloadMissingChildren = True
         Else
             downloadMissingChildren = True
         End If
