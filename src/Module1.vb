@@ -148,22 +148,22 @@ Module Module1
     Public Function convertInches(ByVal inchesToConvert)
         Dim convertedText As String
         Dim Feet As String, Inches As String, Part(2) As String
-        Dim convertedString As Single = CStr(inchesToConvert / 12)
+        Dim decimalFeet As Single = CStr(inchesToConvert / 12)
 
-        Feet = convertedString
+        Feet = decimalFeet
         ' to establish error mode
         On Error Resume Next
-        Dim strNum As Integer = InStrRev(CStr(convertedString), ".") - 1
+        Dim strNum As Integer = InStrRev(CStr(decimalFeet), ".") - 1
         'If InStrRev returns a -1, do not try to use it in Left
         If strNum >= 0 Then
-            Feet = Left(CStr(convertedString), strNum)
+            Feet = Left(CStr(decimalFeet), strNum)
         Else
-            Feet = convertedString
+            Feet = decimalFeet
         End If
 
         If Err.Number Then
             Err.Clear()
-            Feet = convertedString
+            Feet = decimalFeet
         End If
 
         Part(1) = inchesToConvert - (Feet * 12)
