@@ -226,7 +226,7 @@ Module Module1
                 convertedText = ""
         End Select
 
-        Return Feet & "'" & "" & Inches & "" & convertedText & ChrW(34)
+        Return Feet & "'" & Inches & convertedText & ChrW(34)
     End Function
 
     Public Function DownloadString(ByVal URL As String, Optional ByVal Timeout As Integer = 5000) As String
